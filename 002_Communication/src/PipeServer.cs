@@ -161,7 +161,7 @@ namespace Communication
 		}
 		private void EndReadCallBack(IAsyncResult result)
 		{
-			// Reads continue while connected; a zero-byte read with the pipe no longer connected
+			// Reads continue while connected; a zero-byte read (the client closed) or a lost pipe
 			// starts the recreate cycle below.
 			int bytesRead = _pipeServer.EndRead(result);
 			if (bytesRead > 0)
@@ -174,7 +174,7 @@ namespace Communication
 			}
 
 
-			if (_pipeServer.IsConnected)
+			if (bytesRead > 0 && _pipeServer.IsConnected)
 			{
 				BeginRead();
 			}
