@@ -744,7 +744,7 @@ Public Class ClassScale
         End Set
     End Property
 
-    <ComponentModel.Description("Sets or gets the kernel mode for serial port communication.")> _
+    <System.ComponentModel.Description("Sets or gets the kernel mode for serial port communication.")> _
     Public Property UseKernelAPI As Boolean
         Get
             Return _UseAPI
@@ -987,7 +987,7 @@ Public Class ClassScale
 
             ' Any Disconnected state is retried on every tick until the user disconnects
             ' explicitly.
-            If Me.ScaleState = CommunicationStatus.Disconnected Then
+            If Me.COMState = CommunicationStatus.Disconnected Then
                 Debug.WriteLine("===================== TRY RECONNECT N ========================")
                 Disconnect("")
                 Go()
@@ -1414,6 +1414,7 @@ Public Class ClassScale
                 End If
 
 
+                Purge()
                 OnGotAnswer(Me, Command, Answer, Parser)
 
                 If _Monitor IsNot Nothing Then
