@@ -182,19 +182,13 @@ Friend MustInherit Class InterfacePort
     ''' Closes and reopens the link, reporting the connection or the error.
     ''' </summary>
     Public Overridable Sub TryReconnect()
-        Dim ErrorMessage As String = "Unable to open " & LinkName
         Try
-            CloseLink()
-            If OpenLink() Then
-                RaiseGotConnection()
-                Exit Sub
-            End If
             CloseLink()
         Catch ex As Exception
             LogFile.LOG_FILE.FileLog(ex)
-            ErrorMessage = ex.Message
+            _Link = Nothing
         End Try
-        RaiseGotConnectionError(ErrorMessage)
+        Connect("")
     End Sub
 
     Protected Sub RaiseGotConnection()
