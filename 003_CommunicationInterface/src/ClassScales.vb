@@ -127,7 +127,8 @@ Public Class ClassScales
             If Not File.Exists(ConfigurationFileName) Then Return Nothing
             If _Text_LoadMessage <> "" Then LogFile.LOG_FILE.FileLog(_Text_LoadMessage & " " & ConfigurationFileName)
             _Sc = New ClassScale
-            _Sc.LoadConfig(ConfigurationFileName)
+            _Sc.Description = ClassScale.GetDescription(ConfigurationFileName)
+            If New ClassDeSerConfiguration().DeSerializeConfig(ConfigurationFileName, _Sc) Is Nothing Then Return Nothing
             If RaiseNewScaleEvent Then RaiseEvent GotNewScale(_Sc, ConfigurationFileName)
             If _Sc IsNot Nothing Then
                 SetText(_Sc)

@@ -686,6 +686,7 @@ Public Class ClassScale
             If Not _isFreeze Then
                 _NowTime = Now
                 _SendingTime = Now
+                _TimeOutTime = Now
             End If
         End Set
     End Property
@@ -2094,49 +2095,40 @@ Public Class ClassScale
 
             _SemaforoInUso = True
 
-            ' Once _Queue exists (the first VER or LANG creates it), this branch is always taken.
-            ' An empty _Queue then falls back to the polling command. The listener queue in the
-            ' Else branch is read only while _Queue has never been created.
-            If _Queue IsNot Nothing Then
-                If _Queue.Count > 0 Then
-                    Dim EnqueueableCommand As IEnqueueableCommand = Nothing
+            ' Commands queued for the scale go first. When that queue is empty, the listener
+            ' queue is served, and then the polling command.
+            If _Queue IsNot Nothing AndAlso _Queue.Count > 0 Then
+                Dim EnqueueableCommand As IEnqueueableCommand = Nothing
 
+                Try
                     Try
-                        Try
-                            EnqueueableCommand = DequeueCommand()
+                        EnqueueableCommand = DequeueCommand()
 
-                            If EnqueueableCommand IsNot Nothing Then
+                        If EnqueueableCommand IsNot Nothing Then
 
-                                _TimeOut = EnqueueableCommand.TimeOutTime
-                                _WaitAfterSendInterval = EnqueueableCommand.WaitAfterCommand
-                                _WaitAnswer = EnqueueableCommand.WaitAnswer
-                                Command = EnqueueableCommand.GetCommandString(_Enc)
+                            _TimeOut = EnqueueableCommand.TimeOutTime
+                            _WaitAfterSendInterval = EnqueueableCommand.WaitAfterCommand
+                            _WaitAnswer = EnqueueableCommand.WaitAnswer
+                            Command = EnqueueableCommand.GetCommandString(_Enc)
 
-                                _CommandReceived = EnqueueableCommand.GetCommandString(_Enc)
-                                _CommandToSend = EnqueueableCommand.GetCommand(_Enc)
+                            _CommandReceived = EnqueueableCommand.GetCommandString(_Enc)
+                            _CommandToSend = EnqueueableCommand.GetCommand(_Enc)
 
-                            End If
+                        End If
 
-                        Catch ex As Exception
-                            LogFile.LOG_FILE.FileLog(ex)
+                    Catch ex As Exception
+                        LogFile.LOG_FILE.FileLog(ex)
 
-                            _TimeOut = _NonQueuedCommandTimeOut
-                            _WaitAnswer = _NonQueuedCommandWaitAnswer
-                            _CommandReceived = _CommunicationCommand
-                            Command = _CommandReceived
-                            _CommandToSend = _Enc.GetBytes(_CommunicationCommand)
+                        _TimeOut = _NonQueuedCommandTimeOut
+                        _WaitAnswer = _NonQueuedCommandWaitAnswer
+                        _CommandReceived = _CommunicationCommand
+                        Command = _CommandReceived
+                        _CommandToSend = _Enc.GetBytes(_CommunicationCommand)
 
-                        End Try
-                    Finally
-                        EnqueueableCommand = Nothing
                     End Try
-                Else
-                    _TimeOut = _NonQueuedCommandTimeOut
-                    _WaitAnswer = _NonQueuedCommandWaitAnswer
-                    _CommandReceived = _CommunicationCommand
-                    Command = _CommandReceived
-                    _CommandToSend = _Enc.GetBytes(_CommunicationCommand)
-                End If
+                Finally
+                    EnqueueableCommand = Nothing
+                End Try
             Else
                 If _CommandQueue IsNot Nothing Then
                     If _CommandQueue.Count > 0 Then
@@ -2491,8 +2483,10 @@ Public Class ClassScale
 
                 ElseIf _CommandReceived = "RELF" Then
                     Try
-                        ' Characters 18 and 19 of the RELF answer are matched against the language
-                        ' codes. Shorter answers leave the code page unchanged.
+                        ' Characters 18 and 19 of the RELF answer, once the 485 address is taken
+                        ' off, are matched against the language codes. Shorter answers leave the
+                        ' code page unchanged.
+                        Comando = Comando.Substring(_Address485.Length)
                         If Comando.Length >= 20 Then
 
 

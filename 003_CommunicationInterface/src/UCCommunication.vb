@@ -65,7 +65,7 @@ Public Class UCCommunication
         TimerInterval = 500
         ConnectionTimeout = 100
         CommunicationCommandTimeout = "500"
-        CodePage = 1252
+        CodePage = -1
         ListenerIPAddress = System.Net.IPAddress.Any.ToString
         ListenerPendingConnectionQueueLenght = 10
     End Sub

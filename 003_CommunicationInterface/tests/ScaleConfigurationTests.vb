@@ -4,13 +4,13 @@ Imports CommunicationInterface
 
 ''' <summary>
 ''' Scale configuration files: what the dialog saves comes back into the scale, and LoadAllScales
-''' loads the Scales folder up to its maximum, raising GotNewScale.
+''' loads the Scales folder up to its maximum, raising GotNewScale and skipping unreadable files.
 ''' </summary>
 <Collection("ScaleEngine")>
 Public Class ScaleConfigurationTests
 
     <Fact>
-    Public Sub SavedConfiguration_LoadsBackIntoTheScale_LoadAllScalesStopsAtItsMaximum()
+    Public Sub SavedConfiguration_LoadsBackIntoTheScale_LoadAllScalesSkipsUnreadableFilesAndStopsAtItsMaximum()
         Dim Folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Configuration", "ComConfig", "Scales")
         Dim FileName As String = SaveScale("HSSaved", Sub(u)
                                                            u.CommunicationMode = ClassScale.ComunicationMode.UseCOM
@@ -39,10 +39,13 @@ Public Class ScaleConfigurationTests
             Ser.Description = "HSSaved2"
             Ser.Capacities = Caps
             Ser.SerializeConfig(Path.Combine(Folder, "HSSaved2.xml"))
+            ' A file cut off mid-file, between the two good ones: it is no scale.
+            File.WriteAllText(Path.Combine(Folder, "HSSaved1.xml"), File.ReadAllText(FileName).Substring(0, 200))
 
             Scales.LoadAllScales(True, 255)
             Dim Sc As ClassScale = Scales.Single(Function(s) s.Description = "HSSaved")
             Assert.Equal(Scales.Count, NewScales.Count)
+            Assert.DoesNotContain("HSSaved1", NewScales)
             Assert.Equal(ClassScale.ComunicationMode.UseCOM, Sc.CommunicationMode)
             Assert.Equal("COM42", Sc.COM_Port)
             Assert.Equal(19200, Sc.COM_Baudrate)
@@ -64,10 +67,11 @@ Public Class ScaleConfigurationTests
             Assert.Equal(ClassCapacity.eUnitaDiMisura.g, Cap.DivisionUnit)
 
             Scales = New ClassScales
-            Scales.LoadAllScales(False, 1)
-            Assert.Equal(1, Scales.Count)
+            Scales.LoadAllScales(False, 2)
+            Assert.Equal({"HSSaved", "HSSaved2"}, Scales.Select(Function(s) s.Description))
         Finally
             File.Delete(FileName)
+            File.Delete(Path.Combine(Folder, "HSSaved1.xml"))
             File.Delete(Path.Combine(Folder, "HSSaved2.xml"))
         End Try
     End Sub

@@ -248,7 +248,7 @@ Public Class ScaleEngineTests
     End Sub
 
     <Fact>
-    Public Sub Rs485_TwoScalesOnOneLine_EachGetsItsOwnAnswers()
+    Public Sub Rs485_TwoScalesAndASilentOneOnOneLine_EachGetsItsOwnAnswers_DisconnectStopsOnlyItsScale()
         Dim Sim As Simulator = StartSimulator(Sub(s)
                                                   s.TcpPort = 47404
                                                   s.Addresses = {"01", "02"}
@@ -262,14 +262,48 @@ Public Class ScaleEngineTests
                                                                      u.TCPPort = "47404"
                                                                      u.Address485 = "02"
                                                                  End Sub), Rec.Scales)
+        ' No scale answers 03: it keeps the line until each of its frames times out.
+        Dim Silent As ClassScale = LoadScale(SaveScale("HS485c", Sub(u)
+                                                                     u.TCPPort = "47404"
+                                                                     u.Address485 = "03"
+                                                                 End Sub), Rec.Scales)
+        Dim Timeouts As New Dictionary(Of ClassScale, Integer) From {{First, 0}, {Second, 0}}
+        Dim FirstDisconnections As Integer = 0
+        AddHandler First.GotTimeout, Sub(s, c) Timeouts(First) += 1
+        AddHandler Second.GotTimeout, Sub(s, c) Timeouts(Second) += 1
+        AddHandler First.GotDisconnection, Sub(s) FirstDisconnections += 1
         Try
             First.Go()
             Second.Go()
+            Silent.Go()
             AssertParsedWeights(Rec, First)
             AssertParsedWeights(Rec, Second)
+
+            ' Time spent frozen while 03 waits does not count toward the others' command timeout.
+            Timeouts(First) = 0
+            Timeouts(Second) = 0
+            Dim FirstCount As Integer = Rec.DataOf(First, "READ").Count
+            Dim SecondCount As Integer = Rec.DataOf(Second, "READ").Count
+            WaitFor(Function() False, 2)
+            Assert.Equal(0, Timeouts(First))
+            Assert.Equal(0, Timeouts(Second))
+            Assert.True(Rec.DataOf(First, "READ").Count >= FirstCount + 2)
+            Assert.True(Rec.DataOf(Second, "READ").Count >= SecondCount + 2)
+
+            ' Disconnecting 01 reports it once and stops 01 alone.
+            Assert.True(First.Disconnect(""))
+            WaitFor(Function() False, 0.3)
+            FirstCount = Rec.DataOf(First, "READ").Count
+            SecondCount = Rec.DataOf(Second, "READ").Count
+            WaitFor(Function() False, 1.5)
+            Assert.Equal(1, FirstDisconnections)
+            Assert.Equal(0, Timeouts(First))
+            Assert.Equal(FirstCount, Rec.DataOf(First, "READ").Count)
+            Assert.True(Rec.DataOf(Second, "READ").Count > SecondCount)
         Finally
             First.Disconnect("")
             Second.Disconnect("")
+            Silent.Disconnect("")
             Sim.Stop()
         End Try
     End Sub

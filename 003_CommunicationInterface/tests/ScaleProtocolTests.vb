@@ -13,23 +13,38 @@ Imports ScaleSimulator
 Public Class ScaleProtocolTests
 
     <Fact>
-    Public Sub LangThenRelf_SwitchTheCodePage()
+    Public Sub LangThenRelf_SwitchTheCodePage_AlsoOnRs485()
         Dim Sim As Simulator = StartSimulator(Sub(s)
                                                   s.TcpPort = 47411
                                                   s.Language = "PL"
                                               End Sub)
+        Dim Sim485 As Simulator = StartSimulator(Sub(s)
+                                                     s.TcpPort = 47417
+                                                     s.Addresses = {"07"}
+                                                     s.Language = "RU"
+                                                 End Sub)
         Dim Rec As New ScalesRecorder
         Dim Sc As ClassScale = LoadScale(SaveScale("HSLang", Sub(u)
                                                                   u.TCPPort = "47411"
                                                                   u.CodePage = -1
                                                               End Sub), Rec.Scales)
+        Dim Sc485 As ClassScale = LoadScale(SaveScale("HSLang485", Sub(u)
+                                                                        u.TCPPort = "47417"
+                                                                        u.Address485 = "07"
+                                                                        u.CodePage = -1
+                                                                    End Sub), Rec.Scales)
         Try
             Assert.Equal(-1, Sc.CodePage)
             Sc.Go()
+            Sc485.Go()
             Assert.True(WaitFor(Function() Sc.CodePage = 1250), "code page " & Sc.CodePage)
+            ' The RELF answer of an RS-485 scale starts with its address.
+            Assert.True(WaitFor(Function() Sc485.CodePage = 1251), "RS-485 code page " & Sc485.CodePage)
         Finally
             Sc.Disconnect("")
+            Sc485.Disconnect("")
             Sim.Stop()
+            Sim485.Stop()
         End Try
     End Sub
 
@@ -88,15 +103,12 @@ Public Class ScaleProtocolTests
 
     <Fact>
     Public Sub RelayListener_AnswersRemoteCommandsAsXml_UpdateGetsTheLastAnswer()
-        ' The listener started from the menu (StartListener) on an expert-mode scale: remote
-        ' commands then reach the scale.
+        ' A polling scale with "Enable server": Go starts the listener, and a remote command goes
+        ' to the scale between two polls once the scale's own queue (VER) is empty.
         Dim Sim As Simulator = StartSimulator(Sub(s) s.TcpPort = 47414)
         Dim Rec As New ScalesRecorder
-        Dim ParserFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Configuration", "ComConfig", "Parsers", "SIM100.xml")
         Dim Sc As ClassScale = LoadScale(SaveScale("HSRelay", Sub(u)
                                                                    u.TCPPort = "47414"
-                                                                   u.ExpertMode = True
-                                                                   u.ParserXMLFile = ParserFile
                                                                    u.ListenerUseListener = True
                                                                    u.ListenerIPAddress = "127.0.0.1"
                                                                    u.ListenerTCPPort = 47415
@@ -105,15 +117,17 @@ Public Class ScaleProtocolTests
         Try
             Sc.Go()
             Assert.True(WaitFor(Function() Rec.DataOf(Sc, "READ").Count > 0))
-            Assert.True(Sc.StartListener(Sc.ListenerIPAddress, Sc.ListenerTCPPort, Sc.ListenerPendingConnectionQueueLenght, Sc.ReceivingSuffix, Sc.CommandTerminator))
+            Assert.Equal(ClassScale.CommunicationStatus.OnLine, Sc.ListenerState)
             Using Remote As New TcpClient("127.0.0.1", 47415)
                 ' While the scale is in timeout a remote command gets no reply, so it is asked again.
-                Dim Answer As String = AskTcp(Remote, "VER")
-                If Answer = "" Then Answer = AskTcp(Remote, "VER")
-                Assert.Contains("<Command CommandName='VER'>", Answer)
-                Assert.Contains("<Answer>VER,SIM100,1.02</Answer>", Answer)
-                Assert.Contains("<Type>SIM100</Type>", Answer)
+                Dim Answer As String = AskTcp(Remote, "WREC")
+                If Answer = "" Then Answer = AskTcp(Remote, "WREC")
+                Assert.Contains("<Command CommandName='WREC'>", Answer)
+                Assert.Contains("<Answer>WREC,000001,", Answer)
+                Assert.Contains("<Unit>kg</Unit>", Answer)
 
+                Dim Polled As Integer = Rec.DataOf(Sc, "READ").Count
+                Assert.True(WaitFor(Function() Rec.DataOf(Sc, "READ").Count > Polled), "polling stopped")
                 Answer = AskTcp(Remote, "UPDATE")
                 Assert.Contains("<Command CommandName=", Answer)
                 Assert.Contains("<Display>", Answer)

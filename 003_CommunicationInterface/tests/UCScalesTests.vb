@@ -151,17 +151,22 @@ Public Class UCScalesTests
 #End Region
 
     <Fact>
-    Public Sub AddNewScale_SavesItsFile_RowConnectsAndShowsWeight_RestartListsItAgain()
-        Dim Sim As Simulator = StartSimulator(Sub(s) s.TcpPort = 47501)
+    Public Sub AddNewScale_SavesItsFile_RowConnectsAndShowsWeight_NegotiatesItsCodePage_RestartListsItAgain()
+        Dim Sim As Simulator = StartSimulator(Sub(s)
+                                                  s.TcpPort = 47501
+                                                  s.Language = "PL"
+                                              End Sub)
         Dim List As UCScales = NewList()
         Try
             Dim Row As ListViewItem = AddThroughDialog(List, "SBAdd", 47501)
 
             Assert.True(File.Exists(Path.Combine(ScalesFolder, "SBAdd.xml")))
+            Assert.Contains("<CodePage Value=""-1"" />", File.ReadAllText(Path.Combine(ScalesFolder, "SBAdd.xml")))
             Assert.NotNull(Row)
             Assert.Equal("TCP:127.0.0.1,47501", Row.SubItems(1).Text)
             Assert.True(WaitFor(Function() WeightShown(Row), 10), "Data column: " & Row.SubItems(4).Text)
             Assert.Equal("Connected", Row.SubItems(2).Text)
+            Assert.True(WaitFor(Function() CType(Row.Tag, ClassScale).CodePage = 1250), "code page " & CType(Row.Tag, ClassScale).CodePage)
 
             Dim Restarted As UCScales = NewList()
             Restarted.LoadScales(False)

@@ -6,12 +6,13 @@ Namespace Global.Common
     Friend Module ModulePorts
 
         ''' <summary>
-        ''' Takes a scale off its shared RS-485 line: it stops taking turns, and the last scale to
-        ''' leave closes the line. Other ports own their line alone and are closed by Disconnect.
+        ''' Releases the turn a scale holds on its shared RS-485 line, so the next scale can send.
+        ''' The scale stays on the line: the port's own Disconnect takes it off.
         ''' </summary>
         Friend Sub DisconnectScale(ByVal Port As CommunicationInterface.InterfacePort)
             If TypeOf Port Is CommunicationInterface.Class485Communication Then
-                CType(Port, CommunicationInterface.Class485Communication).LeaveLine()
+                ' The line goes to the next scale, as when this scale's frame times out.
+                CType(Port, CommunicationInterface.Class485Communication).ManageTimeout()
             End If
         End Sub
 
