@@ -370,8 +370,7 @@ namespace Communication
 			sb.AppendFormat("TIMEOUT_RX={0}\r\n", _transmission.ReadTimeout);
 			sb.AppendFormat("TIMEOUT_TX={0}\r\n", _transmission.SendTimeout);
 			sb.AppendFormat("TERMINATOR={0}\r\n", getTerminatorString());
-			// EncodingName is a display name, which GetEncoding on load may not accept.
-			sb.AppendFormat("ENCODING={0}\r\n", _transmission.Encoding.EncodingName);
+			sb.AppendFormat("ENCODING={0}\r\n", _transmission.Encoding.WebName);
 			try
 			{
 				File.WriteAllText(_filepath, sb.ToString());

@@ -13,15 +13,15 @@ namespace Communication.Tests
 {
 	/// <summary>
 	/// A Device loaded from a settings file talks over each link to a peer that answers
-	/// "ECHO " + what it received; Save then Load gives back the same link.
+	/// "ECHO " + what it received; Save then Load gives back the same link and encoding.
 	/// </summary>
 	public class DeviceLinkTests
 	{
 		#region Methods
-		private static Device LoadDevice(string name, string parameters)
+		private static Device LoadDevice(string name, string parameters, string encoding = "utf-8")
 		{
 			string file = Path.Combine(Path.GetTempPath(), "commtest_" + name + ".dev");
-			File.WriteAllText(file, "NAME=" + name + "\r\nPARAMS=" + parameters + "\r\nTIMEOUT_RX=1500\r\n");
+			File.WriteAllText(file, "NAME=" + name + "\r\nPARAMS=" + parameters + "\r\nTIMEOUT_RX=1500\r\nENCODING=" + encoding + "\r\n");
 			Device device = new Device();
 			Assert.True(device.Load(file));
 			return device;
@@ -45,6 +45,7 @@ namespace Communication.Tests
 			Assert.Equal(expectedParams, loaded.Transmission.ToString());
 			Assert.Equal(1500, loaded.Transmission.ReadTimeout);
 			Assert.Equal(new byte[] { 13, 10 }, loaded.Transmission.Terminator);
+			Assert.Equal(device.Transmission.Encoding.WebName, loaded.Transmission.Encoding.WebName);
 		}
 
 		/// <summary>
@@ -79,7 +80,7 @@ namespace Communication.Tests
 					c.GetStream().Write(answer, 0, answer.Length);
 				}
 			});
-			Device device = LoadDevice("tcp", "TCP-IP:127.0.0.1:47101");
+			Device device = LoadDevice("tcp", "TCP-IP:127.0.0.1:47101", "windows-1252");
 			AssertTalks(device);
 			listener.Stop();
 			AssertSaveLoadKeepsLink(device, "TCP-IP:127.0.0.1:47101");
