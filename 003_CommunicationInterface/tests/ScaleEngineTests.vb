@@ -267,10 +267,11 @@ Public Class ScaleEngineTests
                                                                      u.TCPPort = "47404"
                                                                      u.Address485 = "03"
                                                                  End Sub), Rec.Scales)
-        Dim Timeouts As New Dictionary(Of ClassScale, Integer) From {{First, 0}, {Second, 0}}
+        Dim FirstTimeouts As Integer = 0
+        Dim SecondTimeouts As Integer = 0
         Dim FirstDisconnections As Integer = 0
-        AddHandler First.GotTimeout, Sub(s, c) Timeouts(First) += 1
-        AddHandler Second.GotTimeout, Sub(s, c) Timeouts(Second) += 1
+        AddHandler First.GotTimeout, Sub(s, c) FirstTimeouts += 1
+        AddHandler Second.GotTimeout, Sub(s, c) SecondTimeouts += 1
         AddHandler First.GotDisconnection, Sub(s) FirstDisconnections += 1
         Try
             First.Go()
@@ -280,13 +281,13 @@ Public Class ScaleEngineTests
             AssertParsedWeights(Rec, Second)
 
             ' Time spent frozen while 03 waits does not count toward the others' command timeout.
-            Timeouts(First) = 0
-            Timeouts(Second) = 0
+            FirstTimeouts = 0
+            SecondTimeouts = 0
             Dim FirstCount As Integer = Rec.DataOf(First, "READ").Count
             Dim SecondCount As Integer = Rec.DataOf(Second, "READ").Count
             WaitFor(Function() False, 2)
-            Assert.Equal(0, Timeouts(First))
-            Assert.Equal(0, Timeouts(Second))
+            Assert.Equal(0, FirstTimeouts)
+            Assert.Equal(0, SecondTimeouts)
             Assert.True(Rec.DataOf(First, "READ").Count >= FirstCount + 2)
             Assert.True(Rec.DataOf(Second, "READ").Count >= SecondCount + 2)
 
@@ -297,7 +298,7 @@ Public Class ScaleEngineTests
             SecondCount = Rec.DataOf(Second, "READ").Count
             WaitFor(Function() False, 1.5)
             Assert.Equal(1, FirstDisconnections)
-            Assert.Equal(0, Timeouts(First))
+            Assert.Equal(0, FirstTimeouts)
             Assert.Equal(FirstCount, Rec.DataOf(First, "READ").Count)
             Assert.True(Rec.DataOf(Second, "READ").Count > SecondCount)
         Finally
