@@ -68,11 +68,11 @@ Public Class Translator_WPF
             Dim myTag As String = PropertyManager.getProperty(Child, "Tag")
             If myTag.Trim.Length > 0 Then
                 Dim newText As String = String.Empty
-                ' Only elements with a Content property are changed; the current Content, as
-                ' its ToString text, is the fallback.
+                ' Only elements with a Content property are changed, and only when the tag
+                ' gives a text other than the current Content's, so an image or panel stays.
                 If PropertyManager.HasProperty(Child, "Content") Then
                     newText = getTranslation(myTag, PropertyManager.getProperty(Child, "Content"))
-                    PropertyManager.setProperty(Child, "Content", newText)
+                    If newText <> PropertyManager.getProperty(Child, "Content") Then PropertyManager.setProperty(Child, "Content", newText)
                 End If
             End If
 
