@@ -100,8 +100,9 @@ namespace Communication
             {
                 try
                 {
-                    ManagementObjectSearcher searcher = new ManagementObjectSearcher("root\\WMI", "SELECT PortName FROM MSSerial_PortName");
-                    foreach (ManagementObject qObj in searcher.Get())
+                    using (ManagementObjectSearcher searcher = new ManagementObjectSearcher("root\\WMI", "SELECT PortName FROM MSSerial_PortName"))
+                    using (ManagementObjectCollection results = searcher.Get())
+                    foreach (ManagementObject qObj in results)
                     {
                         if (qObj != null)
                         {
@@ -179,7 +180,7 @@ namespace Communication
 
             try
             {
-                RegistryKey rk = Registry.LocalMachine.OpenSubKey("HARDWARE\\DEVICEMAP\\SERIALCOMM");
+                using (RegistryKey rk = Registry.LocalMachine.OpenSubKey("HARDWARE\\DEVICEMAP\\SERIALCOMM"))
                 foreach (string s in rk.GetValueNames())
                 {
                     string com = rk.GetValue(s).ToString().ToUpper().Trim();
@@ -219,7 +220,7 @@ namespace Communication
 
             try
             {
-                RegistryKey rk = Registry.LocalMachine.OpenSubKey("HARDWARE\\DEVICEMAP\\SERIALCOMM");
+                using (RegistryKey rk = Registry.LocalMachine.OpenSubKey("HARDWARE\\DEVICEMAP\\SERIALCOMM"))
                 foreach (string s in rk.GetValueNames())
                 {
                     string com = rk.GetValue(s).ToString().ToUpper().Trim();
@@ -279,6 +280,7 @@ namespace Communication
                     Debug.WriteLine(ex.Message);
                 }
             }
+            registry.Close();
 
             return wProxy;
         }

@@ -218,13 +218,13 @@ namespace Communication
 			bool ret = false;
 			if (File.Exists(_filepath))
 			{
-				using (FileStream fs = new FileStream(_filepath, FileMode.Open))
+				using (FileStream fs = new FileStream(_filepath, FileMode.Open, FileAccess.Read))
 				{
 					using (StreamReader sr = new StreamReader(fs))
 					{
-						// Lines are split on CR only, so LF remains at line starts and is removed
-						// by Trim below.
-						string[] lines = sr.ReadToEnd().Split('\r');
+						// Lines are split on CR and on LF, so files with either line end load;
+						// the empty pieces between CR and LF hold no '=' and are skipped.
+						string[] lines = sr.ReadToEnd().Split('\r', '\n');
 						ret = LoadFileContent(ref lines);
 						sr.Close();
 					}
@@ -364,13 +364,17 @@ namespace Communication
 			sb.AppendFormat("MODEL={0}\r\n", _model);
 			sb.AppendFormat("FIRMWARE={0}\r\n", _firmware);
 			// PARAMS comes from the transmission's ToString, so only transports that format their
-			// settings round-trip through Load.
-			sb.AppendFormat("PARAMS={0}\r\n", _transmission.ToString());
-			sb.AppendFormat("ADDRESS_485={0}\r\n", _transmission.Address_485);
-			sb.AppendFormat("TIMEOUT_RX={0}\r\n", _transmission.ReadTimeout);
-			sb.AppendFormat("TIMEOUT_TX={0}\r\n", _transmission.SendTimeout);
-			sb.AppendFormat("TERMINATOR={0}\r\n", getTerminatorString());
-			sb.AppendFormat("ENCODING={0}\r\n", _transmission.Encoding.WebName);
+			// settings round-trip through Load. A device without a transmission saves only its
+			// name, model and firmware, as Load reads a file without PARAMS.
+			if (_transmission != null)
+			{
+				sb.AppendFormat("PARAMS={0}\r\n", _transmission.ToString());
+				sb.AppendFormat("ADDRESS_485={0}\r\n", _transmission.Address_485);
+				sb.AppendFormat("TIMEOUT_RX={0}\r\n", _transmission.ReadTimeout);
+				sb.AppendFormat("TIMEOUT_TX={0}\r\n", _transmission.SendTimeout);
+				sb.AppendFormat("TERMINATOR={0}\r\n", getTerminatorString());
+				sb.AppendFormat("ENCODING={0}\r\n", _transmission.Encoding.WebName);
+			}
 			try
 			{
 				File.WriteAllText(_filepath, sb.ToString());

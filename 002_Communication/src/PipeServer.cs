@@ -161,6 +161,10 @@ namespace Communication
 		}
 		private void EndReadCallBack(IAsyncResult result)
 		{
+			// A read ended by Stop is left alone: its stream is disposed and the server stays
+			// stopped.
+			if (_isStopping)
+				return;
 			// Reads continue while connected; a zero-byte read (the client closed) or a lost pipe
 			// starts the recreate cycle below.
 			int bytesRead = _pipeServer.EndRead(result);

@@ -182,6 +182,19 @@ namespace Communication.Tests
 			File.WriteAllText(file, "NAME=bad\r\nPARAMS=TCP-IP:not-an-address:47100\r\n");
 			Assert.False(new Device().Load(file));
 		}
+
+		[Fact]
+		public void Load_ReadsAFileOthersHaveOpenForReading()
+		{
+			string file = Path.Combine(Path.GetTempPath(), "commtest_shared.dev");
+			File.WriteAllText(file, "NAME=shared\r\nPARAMS=TCP-IP:127.0.0.1:47100\r\n");
+			using (new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.Read))
+			{
+				Device device = new Device();
+				Assert.True(device.Load(file));
+				Assert.Equal("shared", device.Name);
+			}
+		}
 		#endregion
 	}
 }

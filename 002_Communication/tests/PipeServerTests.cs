@@ -40,5 +40,45 @@ namespace Communication.Tests
 				server.Stop();
 			}
 		}
+
+		[Fact]
+		public void ClientReadAfterATimedOutReadGetsTheData()
+		{
+			PipeServer server = new PipeServer("commtest_pipe3", Encoding.ASCII);
+			server.Start();
+			try
+			{
+				TransmissionPipeClient client = new TransmissionPipeClient(new TransmissionParams("commtest_pipe3", false));
+				client.ReadTimeout = 300;
+				Assert.True(client.Connect());
+				Assert.Empty(client.Read());
+				server.Send(Encoding.ASCII.GetBytes("LATE\r\n"));
+				Assert.Equal("LATE\r\n", client.ReadString());
+				client.Disconnect();
+			}
+			finally
+			{
+				server.Stop();
+			}
+		}
+
+		[Fact]
+		public void StopWithAClientConnected_ServerStaysStoppedAndClientReadsTheEnd()
+		{
+			PipeServer server = new PipeServer("commtest_pipe4", Encoding.ASCII);
+			server.Start();
+			TransmissionPipeClient client = new TransmissionPipeClient(new TransmissionParams("commtest_pipe4", false));
+			Assert.True(client.Connect());
+			Stopwatch s = Stopwatch.StartNew();
+			while (!server.isClientConnected && s.ElapsedMilliseconds < 5000)
+				Thread.Sleep(20);
+			server.Stop();
+			byte b = 0;
+			Assert.False(client.ReadByte(ref b));
+			client.Disconnect();
+			Thread.Sleep(500);
+			Assert.False(server.isRunning);
+			Assert.False(new TransmissionPipeClient(new TransmissionParams("commtest_pipe4", false)).Connect());
+		}
 	}
 }

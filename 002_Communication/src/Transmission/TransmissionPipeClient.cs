@@ -26,6 +26,7 @@ namespace Communication.Transmission
 		private bool _connected = false;
 
 		private byte[] bufferIN = new byte[0];
+		private IAsyncResult pendingRead = null;
 		private int readed = 0;
 		private bool sent = false;
 		#endregion
@@ -44,6 +45,7 @@ namespace Communication.Transmission
 			if (!isConnected())
 			{
 				_client = new NamedPipeClientStream(".", Params.PIPE_Name, PipeDirection.InOut, PipeOptions.Asynchronous);
+				pendingRead = null;
 				try
 				{
 					// A connect failure is only logged; the result comes from isConnected below.
@@ -60,7 +62,8 @@ namespace Communication.Transmission
 
 		public override void Disconnect()
 		{
-			if (isConnected())
+			// A client whose server already dropped the pipe is closed as well.
+			if (_client != null)
 			{
 				_client.Close();
 				_client.Dispose();
@@ -139,8 +142,11 @@ namespace Communication.Transmission
 			{
 				try
 				{
-					b = (byte)_client.ReadByte();
-					ret = true;
+					// ReadByte gives -1 at the end of the stream (the server closed the pipe).
+					int value = _client.ReadByte();
+					ret = value >= 0;
+					if (ret)
+						b = (byte)value;
 				}
 				catch (Exception ex)
 				{
@@ -161,16 +167,19 @@ namespace Communication.Transmission
 			{
 				// Each pass waits up to ReadTimeout for data; the loop ends when the buffer ends
 				// with the terminator or a pass reads nothing, so a partial message may be
-				// returned.
+				// returned. A pass that times out leaves its read pending, and the next pass
+				// waits on that read and its buffer instead of starting another.
 				do
 				{
-					bufferIN = new byte[2048];
-
 					Stopwatch s = new Stopwatch();
 					s.Start();
 
-					readed = 0;
-					IAsyncResult ar = _client.BeginRead(bufferIN, 0, bufferIN.Length, new AsyncCallback(Read_callback), null);
+					if (pendingRead == null)
+					{
+						bufferIN = new byte[2048];
+						readed = 0;
+						pendingRead = _client.BeginRead(bufferIN, 0, bufferIN.Length, new AsyncCallback(Read_callback), null);
+					}
 					// Wait for response
 					DateTime timeOut = DateTime.Now.AddMilliseconds(this.ReadTimeout);
 					while (DateTime.Now < timeOut)
@@ -186,6 +195,7 @@ namespace Communication.Transmission
 
 					if (readed > 0)
 					{
+						pendingRead = null;
 						int size = buffer.Length;
 						Array.Resize(ref buffer, size + readed);
 						Array.Copy(bufferIN, 0, buffer, size, readed);
