@@ -1158,9 +1158,8 @@ Public Class ClassScale
         End Try
         Try
             Version = Version.Trim
-            ' ListItem must be set here. A Nothing ListItem throws into the catch below and leaves
-            ' _Parser Nothing even when the load worked.
-            ListItem.Text = _Description
+            ' The list item is optional: a scale without one still gets its parser.
+            If ListItem IsNot Nothing Then ListItem.Text = _Description
 
             If _Parser IsNot Nothing Then
                 _Parser = Nothing
@@ -1190,7 +1189,7 @@ Public Class ClassScale
                 ' Resetting the text to _Description first keeps " - Model" from piling up on each
                 ' reload. For example, type "T" with firmware "2.0" gives "T v.2.0".
                 _Model = _Parser.ScaleType + " v." + _Parser.FirmwareVersion
-                ListItem.Text += " - Model " + _Model
+                If ListItem IsNot Nothing Then ListItem.Text += " - Model " + _Model
                 SetupParser = True
             End If
         Catch ex As Exception
@@ -1205,7 +1204,7 @@ Public Class ClassScale
 
         SetupParserExpertMode = False
         Try
-            ListItem.Text = _Description
+            If ListItem IsNot Nothing Then ListItem.Text = _Description
 
             If _Parser IsNot Nothing Then
                 _Parser = Nothing
@@ -1233,7 +1232,7 @@ Public Class ClassScale
                     _Collector.ScaleParser(Me)
                 End If
                 _Model = _Parser.ScaleType + " v." + _Parser.FirmwareVersion
-                ListItem.Text += " - Model " + _Model
+                If ListItem IsNot Nothing Then ListItem.Text += " - Model " + _Model
                 SetupParserExpertMode = True
             End If
         Catch ex As Exception
@@ -1700,7 +1699,7 @@ Public Class ClassScale
     Private Function WriteEmptyElement(ByVal ElementName As String) As String
         Dim StructuredAnswer As String
         Try
-            StructuredAnswer = "<" & ElementName & "/ >"
+            StructuredAnswer = "<" & ElementName & "/>"
         Catch ex As Exception
             LogFile.LOG_FILE.FileLog(ex)
             StructuredAnswer = ""
@@ -1938,9 +1937,8 @@ Public Class ClassScale
                     If _UseAPI Then
 
                         If _Scale Is Nothing Then
-                            ' Here _Port must be a bare number. CInt("COM3") throws, and Connect
-                            ' returns False with that exception message.
-                            _Scale = New ClassAPISerialPort(CInt(_Port), _Baudrate, _Databits, _Parity, _StopBits)
+                            ' _Port has the form "COMn", as AddScale requires; "COM3" gives port 3.
+                            _Scale = New ClassAPISerialPort(CInt(_Port.Substring(_Port.IndexOf("COM") + 3)), _Baudrate, _Databits, _Parity, _StopBits)
                         End If
                     Else
                         If Me.is485 Then
@@ -1994,7 +1992,7 @@ Public Class ClassScale
                 Connect = False
                 If _ListItem IsNot Nothing Then
                     _ListItem.SubItems(2).Text = _Text_DisconnectionScaleMessage
-                    If _ListItem.SubItems.Count >= 6 Then
+                    If _ListItem.SubItems.Count > 6 Then
                         _ListItem.SubItems(6).Text = ErrorMessage
                     End If
                     ' The reconnect timer is armed here only for a 485 scale that has a list item.
@@ -2640,8 +2638,8 @@ Public Class ClassScale
                 ' timeout.
                 If (Convert.ToInt32((((Now.Subtract(_SendingTime).Minutes * 60000) + (Now.Subtract(_SendingTime).Seconds * 1000) + Now.Subtract(_SendingTime).Milliseconds)))) > DEFAULT_COMMAND_TIMEOUT_TIME And Not _WaitingBeforeSend Then
                     'DISCONNECTION EVENT
-                    AppendToLog("Disconnection")
-                    RaiseEvent GotDisconnection(Me)
+                    If _UseLog Then AppendToLog("Disconnection")
+                    OnGotDisconnection()
                     If _Collector IsNot Nothing Then
                         _Collector.ScaleDisconnection(Me)
                     End If
@@ -3307,7 +3305,7 @@ Public Class ClassScale
     End Sub
 
     Public Sub WriteAdvancedData(ByVal Value As String)
-        If _ListItem IsNot Nothing AndAlso _ListItem.SubItems.Count >= 6 Then
+        If _ListItem IsNot Nothing AndAlso _ListItem.SubItems.Count > 6 Then
             _ListItem.SubItems(6).Text = Value
         End If
     End Sub

@@ -1208,8 +1208,9 @@ Public Class UCScales
                 If _SelectedScales Is Nothing Then _SelectedScales = New List(Of ClassScale)
                 For Each _Ls In ListViewScales.Items
                     Try
-                        ' In single mode only the row behind the event keeps its check. Every
-                        ' other row is unchecked and dropped, so at most one scale stays selected.
+                        ' In single mode only the row behind the event keeps its check. When it is
+                        ' checked, every other row is unchecked and dropped, so at most one scale
+                        ' stays selected; unchecking a row (also from here) leaves the others alone.
                         If _Ls.Index = e.Item.Index Then
                             If e.Item.Checked Then
                                 If _SelectedScales IsNot Nothing Then
@@ -1226,7 +1227,7 @@ Public Class UCScales
                                 End If
                                 _Ls.BackColor = Color.White
                             End If
-                        Else
+                        ElseIf e.Item.Checked Then
                             If _SelectedScales IsNot Nothing Then
                                 If _SelectedScales.Contains(CType(_Ls.Tag, ClassScale)) Then
                                     _SelectedScales.Remove(CType(_Ls.Tag, ClassScale))
@@ -1266,12 +1267,12 @@ Public Class UCScales
                                 End If
                             End If
 
-                            ' Every row is cleared first, so after each event _SelectedScales
-                            ' holds at most e.Item, even when several rows are selected.
-                            If _Ls Is e.Item And e.IsSelected Then
-                                If Not _SelectedScales.Contains(CType(e.Item.Tag, ClassScale)) Then
-                                    _SelectedScales.Add(CType(e.Item.Tag, ClassScale))
-                                    e.Item.BackColor = Color.Yellow
+                            ' Every row is cleared first and then added back while it is selected,
+                            ' so _SelectedScales holds all the selected rows.
+                            If _Ls.Selected Then
+                                If Not _SelectedScales.Contains(CType(_Ls.Tag, ClassScale)) Then
+                                    _SelectedScales.Add(CType(_Ls.Tag, ClassScale))
+                                    _Ls.BackColor = Color.Yellow
                                 End If
                             End If
                         Catch ex As Exception

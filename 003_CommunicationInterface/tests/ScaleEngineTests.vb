@@ -188,6 +188,21 @@ Public Class ScaleEngineTests
     End Sub
 
     <Fact>
+    Public Sub Tcp_ScaleWithoutListRow_GetsItsParser()
+        Dim Sim As Simulator = StartSimulator(Sub(s) s.TcpPort = 47406)
+        Dim Rec As New ScalesRecorder
+        Dim Sc As ClassScale = Rec.Scales.LoadScale(SaveScale("HSNoRow", Sub(u) u.TCPPort = "47406"), False)
+        Sc.Collector = Rec.Scales
+        Try
+            Sc.Go()
+            AssertParsedWeights(Rec, Sc)
+        Finally
+            Sc.Disconnect("")
+            Sim.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Tcp_LostScale_TimesOutThenDisconnectsAndReconnects()
         Dim Sim As Simulator = StartSimulator(Sub(s) s.TcpPort = 47402)
         Dim Rec As New ScalesRecorder
@@ -225,8 +240,10 @@ Public Class ScaleEngineTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub Serial_GoPollsParsedWeights()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub Serial_GoPollsParsedWeights(ByVal KernelAPI As Boolean)
         Dim Socat As Process = StartSerialPair("COM41")
         Dim Sim As Simulator = Nothing
         Dim Rec As New ScalesRecorder
@@ -234,6 +251,7 @@ Public Class ScaleEngineTests
                                                                     u.CommunicationMode = ClassScale.ComunicationMode.UseCOM
                                                                     u.Port = "COM41"
                                                                     u.Baudrate = 9600
+                                                                    u.UseKernelAPI = KernelAPI
                                                                 End Sub), Rec.Scales)
         Try
             Sim = StartSimulator(Sub(s) s.SerialPath = "COM41b")

@@ -277,6 +277,35 @@ Public Class UCScalesTests
     End Sub
 
     <Fact>
+    Public Sub SelectedScales_FollowTheChecksInSingleMode_AndTheSelectedRowsInMultiMode()
+        Dim List As UCScales = NewList()
+        Try
+            SaveAndList(List, "SBSel1", 47509)
+            Dim Second As ListViewItem = SaveAndList(List, "SBSel2", 47509)
+            Dim First As ListViewItem = RowOf(List, "SBSel1")
+            List.EnableMultiSelect = False
+            List.ShowCheckBoxes = True
+            First.Checked = True
+            Second.Checked = True
+            Assert.False(First.Checked)
+            Assert.Equal({CType(Second.Tag, ClassScale)}, List.SelectedScales)
+
+            Second.Checked = False
+            List.ShowCheckBoxes = False
+            List.EnableMultiSelect = True
+            First.Selected = True
+            Second.Selected = True
+            Assert.Equal(2, List.SelectedScales.Count)
+            First.Selected = False
+            Assert.Equal({CType(Second.Tag, ClassScale)}, List.SelectedScales)
+        Finally
+            List.FindForm.Close()
+            File.Delete(Path.Combine(ScalesFolder, "SBSel1.xml"))
+            File.Delete(Path.Combine(ScalesFolder, "SBSel2.xml"))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Details_MonitorShowsModelAndSpeed()
         Dim Sim As Simulator = StartSimulator(Sub(s) s.TcpPort = 47508)
         Dim List As UCScales = NewList()
