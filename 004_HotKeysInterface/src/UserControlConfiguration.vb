@@ -230,10 +230,10 @@ Public Class UserControlConfiguration
 
             Try
 
-                ' This handler runs for deselection as well as selection, so Key takes the Tag of
-                ' whichever item changed last. The Tag holds the Keys value stored when the list
-                ' was filled.
-                Me.Key = e.Item.Tag
+                ' This handler runs for deselection as well as selection: a selected item gives
+                ' Key its Tag (the Keys value stored when the list was filled), a deselected one
+                ' leaves no key.
+                Me.Key = If(e.IsSelected, e.Item.Tag, Keys.None)
 
                 For Each lvi In ListViewKeys.Items
                     If Not lvi Is Nothing Then
@@ -241,9 +241,9 @@ Public Class UserControlConfiguration
                     End If
                 Next
 
-                ' The other rows were just reset to white, so only this row shows the control
-                ' colour.
-                e.Item.BackColor = Color.FromKnownColor(KnownColor.Control)
+                ' The other rows were just reset to white, so only this row, when selected, shows
+                ' the control colour.
+                If e.IsSelected Then e.Item.BackColor = Color.FromKnownColor(KnownColor.Control)
 
             Catch ex As Exception
 
@@ -394,24 +394,19 @@ Public Class UserControlConfiguration
 
             End If
 
-            ' Because of this guard, Case Keys.None below is never reached. A None modifier leaves
-            ' whichever radio button is already checked.
-            If Not Me.KeyModifier = Keys.None Then
-
-                Select Case Me.KeyModifier
-                    Case Keys.None
-                        RadioButtonNone.Checked = True
-                    Case Keys.Alt
-                        RadioButtonAlt.Checked = True
-                    Case Keys.Control
-                        RadioButtonControl.Checked = True
-                    Case Keys.Shift
-                        RadioButtonShift.Checked = True
-                    Case Keys.LWin
-                        RadioButtonWin.Checked = True
-                End Select
-
-            End If
+            ' Every stored modifier, None included, checks its radio button.
+            Select Case Me.KeyModifier
+                Case Keys.None
+                    RadioButtonNone.Checked = True
+                Case Keys.Alt
+                    RadioButtonAlt.Checked = True
+                Case Keys.Control
+                    RadioButtonControl.Checked = True
+                Case Keys.Shift
+                    RadioButtonShift.Checked = True
+                Case Keys.LWin
+                    RadioButtonWin.Checked = True
+            End Select
 
             ' A Nothing footer, or any string other than the four cases, leaves the footer radio
             ' buttons unchanged.
@@ -471,7 +466,7 @@ Public Class UserControlConfiguration
 
             ObjKeys = Keys.None
 
-            ' Unlike SetParameters, a None modifier is applied here. Footer is matched without a
+            ' As in SetParameters, a None modifier is applied here. Footer is matched without a
             ' Nothing check: VB string comparison treats Nothing as "", so a Nothing footer checks
             ' NONE.
             Select Case Me.KeyModifier

@@ -78,7 +78,7 @@ Public Class UserControlConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub ReloadRefillsTheKeysAndAppliesANoneModifierAndFooter()
+    Public Sub SetParametersAndReloadApplyANoneModifierAndFooter_ReloadRefillsTheKeys()
         Using Form As New Form(), Control As New UserControlConfiguration()
             Form.Controls.Add(Control)
             Form.Show()
@@ -88,8 +88,9 @@ Public Class UserControlConfigurationTests
             Control.Footer = ""
 
             Control.SetParameters()
-            Assert.True(Find(Of RadioButton)(Control, "RadioButtonAlt").Checked)
+            Assert.True(Find(Of RadioButton)(Control, "RadioButtonNone").Checked)
 
+            Find(Of RadioButton)(Control, "RadioButtonAlt").Checked = True
             Control.Reload()
 
             Assert.Equal(11, Find(Of ListView)(Control, "ListViewKeys").Items.Count)
