@@ -71,8 +71,9 @@ Public Class Translator_WPF
                 ' Only elements with a Content property are changed, and only when the tag
                 ' gives a text other than the current Content's, so an image or panel stays.
                 If PropertyManager.HasProperty(Child, "Content") Then
-                    newText = getTranslation(myTag, PropertyManager.getProperty(Child, "Content"))
-                    If newText <> PropertyManager.getProperty(Child, "Content") Then PropertyManager.setProperty(Child, "Content", newText)
+                    Dim oldText As String = PropertyManager.getProperty(Child, "Content")
+                    newText = getTranslation(myTag, oldText)
+                    If newText <> oldText Then PropertyManager.setProperty(Child, "Content", newText)
                 End If
             End If
 
