@@ -1696,11 +1696,9 @@ Public Class UCScales
             'Il test al if successivo è stato aggiunto per il caso in cui la descrizione non venga inserita,
             'verrebbe assegnata come descrizione il nome del file ma in questo caso abbiamo un file senza nome.
             If _DescrizioneGiàPresenteInElencoBilance = False Then
-                ' _Scales is the backing field that Visual Basic generates for the WithEvents
-                ' field Scales, so this adds to the same collection. A scale with an empty
-                ' description is not added, and neither is one whose description is already used
-                ' by a listed scale.
-                If NewScale.Description <> "" Then _Scales.Add(NewScale)
+                ' A scale with an empty description is not added, and neither is one whose
+                ' description is already used by a listed scale.
+                If NewScale.Description <> "" Then Scales.Add(NewScale)
             End If
         Catch ex As Exception
             LogFile.LOG_FILE.FileLog(ex)
