@@ -39,7 +39,7 @@ Partial Class UCScales
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator()
         Me.StartListenerToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.StopListenerToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator()
         Me.ToolStripMenuItemDetails = New System.Windows.Forms.ToolStripMenuItem()
         Me.ImageListScales = New System.Windows.Forms.ImageList(Me.components)
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
@@ -60,7 +60,7 @@ Partial Class UCScales
         '
         'ContextMenuStripScales
         '
-        Me.ContextMenuStripScales.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItemAdd, Me.ToolStripMenuItemAddTS, Me.ToolStripMenuItemConfigure, Me.ToolStripMenuItemDelete, Me.ToolStripSeparator1, Me.ToolStripMenuItemConnect, Me.ToolStripMenuItemDisconnect, Me.ToolStripSeparator2, Me.StartListenerToolStripMenuItem, Me.StopListenerToolStripMenuItem, Me.ToolStripMenuItem2, Me.ToolStripMenuItemDetails})
+        Me.ContextMenuStripScales.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItemAdd, Me.ToolStripMenuItemAddTS, Me.ToolStripMenuItemConfigure, Me.ToolStripMenuItemDelete, Me.ToolStripSeparator1, Me.ToolStripMenuItemConnect, Me.ToolStripMenuItemDisconnect, Me.ToolStripSeparator2, Me.StartListenerToolStripMenuItem, Me.StopListenerToolStripMenuItem, Me.ToolStripSeparator3, Me.ToolStripMenuItemDetails})
         Me.ContextMenuStripScales.Name = "ContextMenuStripScales"
         Me.ContextMenuStripScales.Size = New System.Drawing.Size(194, 220)
         '
@@ -141,11 +141,11 @@ Partial Class UCScales
         Me.StopListenerToolStripMenuItem.Text = "Stop Listener"
         Me.StopListenerToolStripMenuItem.Visible = False
         '
-        'ToolStripMenuItem2
+        'ToolStripSeparator3
         '
-        Me.ToolStripMenuItem2.Name = "ToolStripMenuItem2"
-        Me.ToolStripMenuItem2.Size = New System.Drawing.Size(190, 6)
-        Me.ToolStripMenuItem2.Visible = False
+        Me.ToolStripSeparator3.Name = "ToolStripSeparator3"
+        Me.ToolStripSeparator3.Size = New System.Drawing.Size(190, 6)
+        Me.ToolStripSeparator3.Visible = False
         '
         'ToolStripMenuItemDetails
         '
@@ -310,7 +310,7 @@ Partial Class UCScales
     Friend WithEvents ToolStripMenuItemDetails As ToolStripMenuItem
     Public WithEvents StartListenerToolStripMenuItem As ToolStripMenuItem
     Public WithEvents StopListenerToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem2 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
     Friend WithEvents ImageListScales As ImageList
     Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
     Friend WithEvents UcGradientLabelAvailableScales As UCGradientLabel

@@ -1336,14 +1336,14 @@ Public Class UCScales
                     ' ListenerUseListener.
                     StartListenerToolStripMenuItem.Visible = CType(ListViewScales.SelectedItems.Item(0).Tag, ClassScale).ListenerUseListener And (AllowScaleManagement = True)
                     StopListenerToolStripMenuItem.Visible = CType(ListViewScales.SelectedItems.Item(0).Tag, ClassScale).ListenerUseListener And (AllowScaleManagement = True)
-                    ToolStripMenuItem2.Visible = CType(ListViewScales.SelectedItems.Item(0).Tag, ClassScale).ListenerUseListener
+                    ToolStripSeparator3.Visible = CType(ListViewScales.SelectedItems.Item(0).Tag, ClassScale).ListenerUseListener
                 Catch ex As Exception
                     ' Any failure, such as a Tag that is not a ClassScale, hides all three
                     ' listener items.
                     LogFile.LOG_FILE.FileLog(ex)
                     StartListenerToolStripMenuItem.Visible = False
                     StopListenerToolStripMenuItem.Visible = False
-                    ToolStripMenuItem2.Visible = False
+                    ToolStripSeparator3.Visible = False
                 End Try
             End If
         End If
