@@ -1019,7 +1019,6 @@ Public Class ClassScale
         Else
             If _Parser IsNot Nothing Then
                 Dim _Command As ClassParser.ClassCommand = Nothing
-                Dim Invalid As Boolean = False
 
                 Try
                     Try
@@ -1066,7 +1065,6 @@ Public Class ClassScale
     Private Sub SetupParser(Command As String, Answer As String)
         If Command.IndexOf("VER") <> -1 Or Answer.IndexOf("VER") <> -1 Then
             Dim Parser As ClassParser.ClassCommand = Nothing
-            Dim Result As String = String.Empty
             Dim Invalid As Boolean = False
 
             ' Cleared before parsing, so each ReLoadParser allows one VER attempt.
@@ -1088,7 +1086,6 @@ Public Class ClassScale
                                     Parser.ParseAnswer(Answer.Substring(2), Invalid, _Parser.ScaleType)
                                 End If
                             End If
-                            Result = Parser.DisplayValue
                             If Invalid Then
                                 RaiseEvent GotParserError()
                                 If _Collector IsNot Nothing Then
@@ -1107,7 +1104,6 @@ Public Class ClassScale
                 End If
             Catch ex As Exception
                 LogFile.LOG_FILE.FileLog(ex)
-                Result = Answer
             Finally
                 Parser = Nothing
             End Try
@@ -1264,7 +1260,6 @@ Public Class ClassScale
         _WaitBeforeSend = Now.AddMilliseconds(_WaitAfterSendInterval)
         _WaitAfterSendInterval = 0
 
-        Dim Parameter As ClassParser.ClassParameter = Nothing
         Dim Invalid As Boolean = False
 
         Dim Values() As String = Nothing
@@ -1434,7 +1429,6 @@ Public Class ClassScale
                 LogFile.LOG_FILE.FileLog(ex)
             End Try
         Finally
-            Parameter = Nothing
             _Queued = False
         End Try
     End Sub
@@ -1825,8 +1819,6 @@ Public Class ClassScale
                     If _Scale IsNot Nothing Then
                         _Scale = Nothing
                     End If
-
-                    Dim _UDP As ClassUDPCommunication = Nothing
                     If Me.is485 Then
                         If _Scale Is Nothing Then
                             _Scale = New Class485Communication(_Address485, _IPAddress, CLng(_TCPPort))
@@ -2079,8 +2071,6 @@ Public Class ClassScale
 
         Dim Command As String = String.Empty
         Dim ESEGUITO As Boolean = False
-        Dim DebugInfo As String = ""
-        Dim CommandToSend() As Byte
 
         If Not _SemaforoInUso Or _OnlyListen Then
             If _WaitAnswer Then
@@ -2269,8 +2259,6 @@ Public Class ClassScale
         Dim Comando As String = String.Empty
 
         Dim Trovato As Boolean = False
-
-        Dim ErrorMessage As String = String.Empty
 
         Dim CurrentReceivedPart As String = String.Empty
 
@@ -2517,7 +2505,6 @@ Public Class ClassScale
 
                     If _Parser IsNot Nothing Then
                         Dim _Command As ClassParser.ClassCommand = Nothing
-                        Dim Invalid As Boolean = False
 
                         Try
                             Try
@@ -3243,7 +3230,6 @@ Public Class ClassScale
 
         Dim MyConfiguration As ClassDeSerConfiguration = Nothing
         Dim SerialConfiguration As UCCommunication = Nothing
-        Dim FInfo As FileInfo = Nothing
 
         Description = GetDescription(ConfigurationFileName)
 

@@ -1620,7 +1620,6 @@ Public Class UCScales
 
         Dim _ConfigurazioneEseguita As Boolean = False
         Dim _Frm As FormConfiguration = Nothing
-        Dim _Ser As ClassDeSerConfiguration = Nothing
         Dim _Scale As ClassScale = Nothing
 
         ' An existing scale is disconnected before its settings are edited. For a new device Value
@@ -1786,7 +1785,6 @@ Public Class UCScales
     Public Function ConfigureSelectedScale(ByRef Item As ClassScale, ByVal _AutoConnectScale As Boolean) As ClassScale
         Dim _Frm As FormConfiguration = Nothing
         Dim _OldScale As ClassScale = Nothing
-        Dim _Ser As ClassDeSerConfiguration = Nothing
         Dim _DeSer As ClassDeSerConfiguration = Nothing
         Dim _File As FileInfo = Nothing
         Dim _Sc As ClassScale = Nothing
@@ -1913,7 +1911,6 @@ Public Class UCScales
                 Finally
                     If _File IsNot Nothing Then _File = Nothing
                     If _Frm IsNot Nothing Then _Frm = Nothing
-                    If _Ser IsNot Nothing Then _Ser = Nothing
                     If _DeSer IsNot Nothing Then _DeSer = Nothing
                 End Try
             End If
