@@ -2623,7 +2623,7 @@ Public Class ClassScale
                 ' This elapsed value adds Minutes but not Hours. For example, 1 min 2.5 s gives
                 ' 62500 ms, so a silence longer than 10 s raises a disconnection here, not a
                 ' timeout.
-                If (Convert.ToInt32((((Now.Subtract(_SendingTime).Minutes * 60000) + (Now.Subtract(_SendingTime).Seconds * 1000) + Now.Subtract(_SendingTime).Milliseconds)))) > DEFAULT_COMMAND_TIMEOUT_TIME And Not _WaitingBeforeSend Then
+                If ((Now.Subtract(_SendingTime).Minutes * 60000) + (Now.Subtract(_SendingTime).Seconds * 1000) + Now.Subtract(_SendingTime).Milliseconds) > DEFAULT_COMMAND_TIMEOUT_TIME And Not _WaitingBeforeSend Then
                     'DISCONNECTION EVENT
                     If _UseLog Then AppendToLog("Disconnection")
                     OnGotDisconnection()
@@ -2644,7 +2644,7 @@ Public Class ClassScale
                     'We must check if the Timeout is expired
                     'Otherwise nothing happen
 
-                    If (Convert.ToInt32((((Now.Subtract(_TimeOutTime).Minutes * 60000) + (Now.Subtract(_TimeOutTime).Seconds * 1000) + Now.Subtract(_TimeOutTime).Milliseconds)))) > _TimeOut And Not _WaitingBeforeSend Then
+                    If ((Now.Subtract(_TimeOutTime).Minutes * 60000) + (Now.Subtract(_TimeOutTime).Seconds * 1000) + Now.Subtract(_TimeOutTime).Milliseconds) > _TimeOut And Not _WaitingBeforeSend Then
                         'TIMEOUT EVENT
                         OnGotTimeout(_Enc.GetString(_CommandToSend))
                         _SemaforoInUso = False
