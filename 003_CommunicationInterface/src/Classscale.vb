@@ -2965,13 +2965,6 @@ Public Class ClassScale
         _Timer.Stop()
         Try
 
-            If _Scale Is Nothing Then
-                Try
-                    _Scale = _Scale
-                Catch ex As Exception
-                    LogFile.LOG_FILE.FileLog(ex)
-                End Try
-            End If
             ' When _Scale is Nothing, this line throws into the catch below. The timer still
             ' starts, and Send then reports the disconnection.
             _Scale.WriteTimeOut = CommandTimeOutTime
@@ -3027,13 +3020,6 @@ Public Class ClassScale
         _Timer.Stop()
 
         Try
-            If _Scale Is Nothing Then
-                Try
-                    _Scale = _Scale
-                Catch ex As Exception
-                    LogFile.LOG_FILE.FileLog(ex)
-                End Try
-            End If
             If _Scale.CommunicationStatus = CommunicationStatus.Disconnected Then
                 _Scale.Connect("")
             End If
