@@ -241,8 +241,7 @@ namespace Communication
         /// </summary>
         public static WebProxy getProxy()
         {
-            WebProxy wProxy = null;
-            wProxy = new WebProxy();
+            WebProxy wProxy = new WebProxy();
 
             bool proxyEnabled = false;
             // CreateSubKey opens the key, creating it if absent, so registry is not null here.

@@ -187,7 +187,7 @@ namespace Communication
 			{
 				// Each terminator byte is written as its decimal value in brackets; {13,10} gives
 				// "[13][10]", the form the TERMINATOR key reads back.
-				st += string.Format("[{0}]", (int)b);
+				st += string.Format("[{0}]", b);
 			}
 			return st;
 		}

@@ -171,9 +171,6 @@ namespace Communication.Transmission
 				// waits on that read and its buffer instead of starting another.
 				do
 				{
-					Stopwatch s = new Stopwatch();
-					s.Start();
-
 					if (pendingRead == null)
 					{
 						bufferIN = new byte[2048];
@@ -190,7 +187,6 @@ namespace Communication.Transmission
 						}
 						Thread.Sleep(10);
 					}
-					s.Stop();
 
 
 					if (readed > 0)
