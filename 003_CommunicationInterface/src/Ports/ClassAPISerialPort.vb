@@ -2,8 +2,8 @@ Imports System.IO.Ports
 
 ''' <summary>
 ''' The serial port chosen by number ("kernel API" in the configuration): port 3 is COM3. It opens
-''' the line through the serial link of part 002 like ClassCOMCommunication, so there is one serial
-''' layer; the kernel API settings are turned into the System.IO.Ports ones.
+''' the line through the serial link of Communication like ClassCOMCommunication, so there is one
+''' serial layer; the kernel API settings are turned into the System.IO.Ports ones.
 ''' </summary>
 Friend Class ClassAPISerialPort
     Inherits ClassCOMCommunication

@@ -2,7 +2,7 @@ Imports System.IO.Ports
 Imports Communication.Transmission
 
 ''' <summary>
-''' A scale on a serial line, through the serial link of part 002.
+''' A scale on a serial line, through the serial link of Communication.
 ''' </summary>
 Friend Class ClassCOMCommunication
     Inherits InterfacePort

@@ -3,8 +3,8 @@ Imports Communication.Enums
 Imports Communication.Transmission
 
 ''' <summary>
-''' A scale on a TCP socket, through the TCP link of part 002. With UseProxy the socket goes to the
-''' proxy address and port, which relays to the scale.
+''' A scale on a TCP socket, through the TCP link of Communication. With UseProxy the socket goes
+''' to the proxy address and port, which relays to the scale.
 ''' </summary>
 Friend Class ClassTCPCommunication
     Inherits InterfacePort

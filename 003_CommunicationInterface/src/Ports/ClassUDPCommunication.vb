@@ -2,7 +2,7 @@ Imports Communication.Enums
 Imports Communication.Transmission
 
 ''' <summary>
-''' A scale reached by UDP datagrams, through the UDP link of part 002.
+''' A scale reached by UDP datagrams, through the UDP link of Communication.
 ''' </summary>
 Friend Class ClassUDPCommunication
     Inherits InterfacePort

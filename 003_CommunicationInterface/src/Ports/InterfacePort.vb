@@ -5,8 +5,8 @@ Imports Communication.Transmission
 ''' A port to one scale. ClassScale polls it on its timer: Read returns at once whatever has
 ''' arrived (ClassScale frames answers itself by prefix, suffix and 485 address), and WriteBytes
 ''' sends a frame exactly as ClassScale built it. The serial, TCP and UDP ports drive the matching
-''' link of part 002 with no terminator and no read wait, because a link that waits for its own
-''' terminator would block the timer and cut frames that ClassScale must see whole.
+''' link of Communication with no terminator and no read wait, because a link that waits for its
+''' own terminator would block the timer and cut frames that ClassScale must see whole.
 ''' Answers are read by polling, so the ports do not raise GotAnswer, GotNoAnswer or GotTimeout;
 ''' ClassScale measures the timeouts itself.
 ''' </summary>
@@ -76,7 +76,7 @@ Friend MustInherit Class InterfacePort
     End Property
 
     ''' <summary>
-    ''' Kept for the port; the TCP link of part 002 waits TransmissionBase.DEFAULT_TIMEOUT_CONNECT.
+    ''' Kept for the port; the TCP link of Communication waits TransmissionBase.DEFAULT_TIMEOUT_CONNECT.
     ''' </summary>
     Public WriteOnly Property ConnectionTimeOut As Integer
         Set(ByVal value As Integer)
@@ -93,7 +93,7 @@ Friend MustInherit Class InterfacePort
 
 #Region " Methods "
     ''' <summary>
-    ''' Builds the part 002 link from the port settings.
+    ''' Builds the Communication link from the port settings.
     ''' </summary>
     Protected Overridable Function CreateLink() As TransmissionBase
         Return Nothing
