@@ -661,9 +661,9 @@ Public Class ClassScale
     ''' </summary>
     Public ReadOnly Property is485 As Boolean
         Get
-            Dim Dummy As Integer = -1
-            If Integer.TryParse(_Address485, Dummy) Then
-                If Dummy > -1 Then
+            Dim Address As Integer = -1
+            If Integer.TryParse(_Address485, Address) Then
+                If Address > -1 Then
                     Return True
                 Else
                     Return False
@@ -867,7 +867,7 @@ Public Class ClassScale
         End If
     End Sub
 
-    Private Sub InterfacePort_GotConnectionError(ByVal COMCommunicationClass As Object, ByVal ErrorMessage As String) Handles _Scale.GotConnectionError
+    Private Sub InterfacePort_GotConnectionError(ByVal CommunicationClass As Object, ByVal ErrorMessage As String) Handles _Scale.GotConnectionError
         OnGotConnectionError(ErrorMessage)
         If _Collector IsNot Nothing Then
             _Collector.ScaleConnectionError(Me, ErrorMessage)
@@ -899,7 +899,7 @@ Public Class ClassScale
         RaiseEvent GotConnectionError(Me, ErrorMessage)
     End Sub
 
-    Private Sub InterfacePort_GotDisconnectionError(ByVal COMCommunicationClass As Object, ByVal ErrorMessage As String) Handles _Scale.GotDisconnectionError
+    Private Sub InterfacePort_GotDisconnectionError(ByVal CommunicationClass As Object, ByVal ErrorMessage As String) Handles _Scale.GotDisconnectionError
         RaiseEvent GotDisconnectionError(Me, ErrorMessage)
         If _Collector IsNot Nothing Then
             _Collector.ScaleDisconnectionError(Me, ErrorMessage)
@@ -1454,14 +1454,14 @@ Public Class ClassScale
         _ScaleState = CommunicationStatus.Connected
     End Sub
 
-    Private Sub _COMInterface_GotNoAnswer() Handles _Scale.GotNoAnswer
+    Private Sub InterfacePort_GotNoAnswer() Handles _Scale.GotNoAnswer
         RaiseEvent GotNoAnswer()
         If _Collector IsNot Nothing Then
             _Collector.ScaleNoAnswer(Me)
         End If
     End Sub
 
-    Private Sub _COMInterface_GotTimeout(ByVal COMCommunicationClass As Object, ByVal _Command As String) Handles _Scale.GotTimeout
+    Private Sub InterfacePort_GotTimeout(ByVal CommunicationClass As Object, ByVal _Command As String) Handles _Scale.GotTimeout
         ' The port reports the full frame, so it is reduced here. ReadAnswer's own timeout passes
         ' the bare _CommandToSend directly.
         OnGotTimeout(ExtractCommandOnly(_Command))
@@ -2734,12 +2734,12 @@ Public Class ClassScale
     ''' </summary>
     Private Function GetCheck(ByVal str As String) As String
         If _Checksum Then
-            Dim ii As Integer = 0
-            Dim jj As Integer = 0
-            For ii = 0 To str.Length - 1
-                jj += Asc(str(ii))
+            Dim i As Integer = 0
+            Dim Sum As Integer = 0
+            For i = 0 To str.Length - 1
+                Sum += Asc(str(i))
             Next
-            Return Format(jj, "000000")
+            Return Format(Sum, "000000")
         Else
             Return ""
         End If
