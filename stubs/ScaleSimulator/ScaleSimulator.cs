@@ -1,5 +1,6 @@
 // Stand-in for the weighing scale (type SIM100) that ClassScale of CommunicationInterface talks to: it
-// answers over TCP, UDP and a serial line (one end of a socat pty pair, see ../serial-pair.sh) the commands ClassScale sends.
+// answers over TCP, UDP and a serial line (one end of a socat pty pair, see ../serial-pair.sh) the
+// commands ClassScale sends.
 // Frame in:  [485 address][command prefix]COMMAND[6-digit checksum][command suffix]
 // Frame out: [answer prefix][485 address]ANSWER[6-digit checksum][answer suffix]
 // The checksum is the sum of the character codes of COMMAND (or ANSWER), six digits ("READ" -> 000284).
